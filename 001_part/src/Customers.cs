@@ -16,9 +16,9 @@ class Customers {
 	    // 入力作業
 	    Console.Out.Write ("ID >");
 	    sID = Console.In.ReadLine ();
-	    // Only an exact lowercase "quit" at the ID prompt ends entry; at the name or age prompt it
-	    // is taken as data.
-	    if (sID.Equals ("quit")) break;
+	    // Only an exact lowercase "quit" at the ID prompt, or the end of input, ends entry; at the
+	    // name or age prompt "quit" is taken as data.
+	    if (sID == null || sID.Equals ("quit")) break;
 	    try {  // IDの妥当性検査と例外処理
 		Customer.checkIDData (sID);
 	    } catch (ArgumentException) {
@@ -31,12 +31,16 @@ class Customers {
 	    for ( ; ; ) {
 		Console.Out.Write ("年齢 >");
 		sAge = Console.In.ReadLine();
+		if (sAge == null) break;  // input ended: the outer loop then ends at the ID prompt
 		int iAge;
 		try {  // Age入力値の妥当性検査と例外処理
 		    iAge = Int32.Parse (sAge);
 		    Customer.checkAgeData (iAge);
 		} catch (FormatException) {
 		    Console.Out.WriteLine ("年齢は数字で入力してください。");
+		    continue;
+		} catch (OverflowException) {
+		    Console.Out.WriteLine ("そんなトシはヘンだ！");
 		    continue;
 		} catch (ImpossibleAgeException e) {
 		    Console.Out.WriteLine (e.Message);

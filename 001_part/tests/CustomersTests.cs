@@ -46,12 +46,12 @@ public class CustomersTests {
 
     [Fact]
     public void BadAgesAreAskedAgainKeepingIdAndName () {
-        var output = Run ("B00001", "quit", "abc", "", "111", "-1", "0", "C00002", "Old", "110", "quit");
+        var output = Run ("B00001", "quit", "abc", "", "111", "-1", "99999999999", "0", "C00002", "Old", "110", "quit");
 
         Assert.Equal (2, Count (output, AgeFormatError));
-        Assert.Equal (2, Count (output, AgeRangeError));
+        Assert.Equal (3, Count (output, AgeRangeError));
         Assert.Equal (2, Count (output, "氏名 >"));
-        Assert.Equal (6, Count (output, "年齢 >"));
+        Assert.Equal (7, Count (output, "年齢 >"));
         Assert.EndsWith ("ID >ID:B00001  氏名:quit(0)\nID:C00002  氏名:Old(110)\n", output);
     }
 }

@@ -89,6 +89,15 @@ public class UDataAccess
             DataReaders = Nothing
         Else
             DataSet.Tables.Remove(ResultType)
+            ' The released table's cursor entry loses its name, so a table loaded again under the
+            ' same name is found at its own new entry.
+            Dim i As Integer
+            For i = 0 To UBound(mDataSetDim) - 1
+                If mDataSetDim(i).Utname = ResultType Then
+                    Exit For
+                End If
+            Next i
+            mDataSetDim(i).Utname = Nothing
         End If
     End Sub
 
@@ -116,7 +125,7 @@ public class UDataAccess
 
         Command.CommandText = CommandText
 
-        If DBType = "OLEDB" Then
+        If DBType <> "SQL" Then
             oledba = New OleDbDataAdapter
             oleds = New DataSet
 
@@ -307,7 +316,7 @@ public class UDataAccess
         ' SqlClient allows one open reader per connection, so release the reader before running
         ' another command.
         If LCase(ResultType) = "datareader" Then
-            If DBType = "OLEDB" Then
+            If DBType <> "SQL" Then
                 OLEReader = Command.ExecuteReader
                 DataReaders = OLEReader
                 ' The first row is read at once, so the reader sits on row one and mEOF is already
@@ -319,7 +328,7 @@ public class UDataAccess
                 mEOF = Not DataReaders.Read
             End If
         Else
-            If DBType = "OLEDB" Then
+            If DBType <> "SQL" Then
                 OLEComm = new OleDbDataAdapter
                 OLEDs = New DataSet
 

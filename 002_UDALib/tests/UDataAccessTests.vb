@@ -40,11 +40,21 @@ Public Class UDataAccessTests
     End Sub
 
     <Fact>
-    Public Sub DBTypeOLEDBTakesTheOleDbBranchWithoutProvider()
+    Public Sub DBTypeOtherThanSQLTakesTheOleDbBranchEverywhere()
         Dim db As New UDALib.UDataAccess
-        db.DBType = "OLEDB"
+        db.DBType = "oledb"
         db.Open(String.Format(Plain, IO.Path.GetTempFileName()))
         Assert.IsType(Of OleDb.OleDbConnection)(db.DBConnection)
+
+        db.GetResultSet("datareader", "SELECT 'a' AS Name")
+        Assert.Equal("a", NameAt(db, "datareader"))
+        db.ReleaseResult("datareader")
+        db.GetResultSet("table", "SELECT 'b' AS Name")
+        Assert.Equal("b", NameAt(db, "table"))
+        db.CommandText = "SELECT 'c' AS Name"
+        Dim made As Object = Nothing
+        db.Fill(made, "filled")
+        Assert.Equal("c", made.Tables("filled").Rows(0)("Name").ToString())
         db.Close()
     End Sub
 
@@ -130,11 +140,14 @@ Public Class UDataAccessTests
     <Theory, MemberData(NameOf(Connections))>
     Public Sub ReleasedResultsGoAndGetResultSetWorksAgain(connection As String)
         Dim db = OpenWithItems(connection)
-        db.GetResultSet("first", "SELECT * FROM Items")
+        db.GetResultSet("first", "SELECT Name FROM Items ORDER BY Id")
         db.GetResultSet("second", "SELECT * FROM Items")
+        db.MoveLast("first")
         db.ReleaseResult("first")
         Assert.False(db.DataSet.Tables.Contains("first"))
         Assert.True(db.DataSet.Tables.Contains("second"))
+        db.GetResultSet("first", "SELECT Name FROM Items ORDER BY Id")
+        Assert.Equal("a", NameAt(db, "first"))
 
         db.GetResultSet("datareader", "SELECT * FROM Items")
         db.ReleaseAllResult()

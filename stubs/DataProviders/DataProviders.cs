@@ -18,7 +18,9 @@ namespace System.Data.SqlClient {
         internal SqlDataReader (DbDataReader reader) : base (reader) { }
     }
 
-    public class SqlDataAdapter : DbDataAdapter { }
+    public class SqlDataAdapter : DbDataAdapter {
+        public new SqlCommand SelectCommand { get => (SqlCommand) base.SelectCommand; set => base.SelectCommand = value; }
+    }
 }
 
 namespace System.Data.OleDb {
@@ -42,7 +44,9 @@ namespace System.Data.OleDb {
         internal OleDbDataReader (DbDataReader reader) : base (reader) { }
     }
 
-    public class OleDbDataAdapter : DbDataAdapter { }
+    public class OleDbDataAdapter : DbDataAdapter {
+        public new OleDbCommand SelectCommand { get => (OleDbCommand) base.SelectCommand; set => base.SelectCommand = value; }
+    }
 }
 
 namespace DataProviders {
