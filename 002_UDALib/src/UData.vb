@@ -305,7 +305,7 @@ public class UDataAccess
     Public Sub GetResultSet(ResultType As String, sqlparam As String )
         Dim OLEReader As OleDbDataReader
         Dim SQLReader As SqlDataReader
-        Dim OLEComm As OleDbDataAdapter
+        Dim OLEda As OleDbDataAdapter
         Dim OLEDs As DataSet
         Dim SQLda As SqlDataAdapter
         Dim SQLds As DataSet
@@ -329,28 +329,28 @@ public class UDataAccess
             End If
         Else
             If DBType <> "SQL" Then
-                OLEComm = new OleDbDataAdapter
+                OLEda = New OleDbDataAdapter
                 OLEDs = New DataSet
 
-                OLEcomm.SelectCommand = Command
+                OLEda.SelectCommand = Command
 
                 If IsNothing(DataSet) Then
-                    OLEcomm.Fill(OLEds, ResultType)
-                    DataSet = OLEds
+                    OLEda.Fill(OLEDs, ResultType)
+                    DataSet = OLEDs
                     ' For the first table, ReDim (1) gives slots 0 and 1; the entry goes in 0 and
                     ' slot 1 stays spare.
                     ReDim Preserve mDataSetDim(1)
                     mDataSetDim(0).Utname = ResultType
                     mDataSetDim(0).URow = 0
                 Else
-                    OLEcomm.Fill(DataSet, ResultType)
+                    OLEda.Fill(DataSet, ResultType)
                     ' Grows by one and fills the previous spare: after a second table UBound is 2
                     ' and its entry sits at 1.
                     ReDim Preserve mDataSetDim(UBound(mDataSetDim ) + 1)
                     mDataSetDim(UBound(mDataSetDim) - 1).Utname = ResultType
                     mDataSetDim(UBound(mDataSetDim ) - 1).URow = 0
                 End If
-                DataAdapter = OLEComm
+                DataAdapter = OLEda
 
             Else
                 SQLda = New SqlDataAdapter
