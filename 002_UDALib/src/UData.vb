@@ -169,8 +169,8 @@ public class UDataAccess
         Command.CommandText = CommandText
         ExecuteNonQuery = Command.ExecuteNonQuery()
     End Function
-    Public Function DataTables(p As String)
-        DataTables = DataSet.Tables(p)
+    Public Function DataTables(TableName As String)
+        DataTables = DataSet.Tables(TableName)
     End Function
 
     Public Function DataResults(ResultType As String)
@@ -189,13 +189,13 @@ public class UDataAccess
         End If
     End Function
 
-    Public Sub MoveFirst(p As String)
-        If LCase(p) = "datareader" Then
+    Public Sub MoveFirst(ResultType As String)
+        If LCase(ResultType) = "datareader" Then
             Exit Sub
         End If
         Dim i As Integer
         For i = 0 To UBound(mDataSetDim) - 1
-            If mDataSetDim(i).Utname = p Then
+            If mDataSetDim(i).Utname = ResultType Then
                 Exit For
             End If
         Next i
@@ -203,42 +203,42 @@ public class UDataAccess
         mDataSetDim(i).URow = 0
     End Sub
 
-    Public Sub MoveLast(p As String)
-        If LCase(p) = "datareader" Then
+    Public Sub MoveLast(ResultType As String)
+        If LCase(ResultType) = "datareader" Then
             Exit Sub
         End If
         Dim i As Integer
         For i = 0 To UBound(mDataSetDim) - 1
-            If mDataSetDim(i).Utname = p Then
+            If mDataSetDim(i).Utname = ResultType Then
                 Exit For
             End If
         Next i
 
         ' With zero rows the cursor becomes -1.
-        mDataSetDim(i).URow = DataSet.Tables(p).Rows.Count - 1
+        mDataSetDim(i).URow = DataSet.Tables(ResultType).Rows.Count - 1
     End Sub
 
-    Public Function RecordCount(p As String) As Integer
-        If LCase(p) <> "datareader" Then
+    Public Function RecordCount(ResultType As String) As Integer
+        If LCase(ResultType) <> "datareader" Then
             Dim i As Integer
             For i = 0 To UBound(mDataSetDim) - 1
-                If mDataSetDim(i).Utname = p Then
+                If mDataSetDim(i).Utname = ResultType Then
                     Exit For
                 End If
             Next i
 
-            RecordCount = DataSet.Tables(p).Rows.Count
+            RecordCount = DataSet.Tables(ResultType).Rows.Count
         End If
     End Function
 
-    Public Sub MovePrevious(p As String)
-        If LCase(p) = "datareader" Then
+    Public Sub MovePrevious(ResultType As String)
+        If LCase(ResultType) = "datareader" Then
             Exit Sub
         End If
 
         Dim i As Integer
         For i = 0 To UBound(mDataSetDim) - 1
-            If mDataSetDim(i).Utname = p Then
+            If mDataSetDim(i).Utname = ResultType Then
                 Exit For
             End If
         Next i
@@ -302,7 +302,7 @@ public class UDataAccess
         End If
     End Function
 
-    Public Sub GetResultSet(ResultType As String, sqlparam As String )
+    Public Sub GetResultSet(ResultType As String, SQLText As String)
         Dim OLEReader As OleDbDataReader
         Dim SQLReader As SqlDataReader
         Dim OLEda As OleDbDataAdapter
@@ -310,8 +310,8 @@ public class UDataAccess
         Dim SQLda As SqlDataAdapter
         Dim SQLds As DataSet
 
-        ' Uses sqlparam, not the CommandText field.
-        command.CommandText = sqlparam
+        ' Uses SQLText, not the CommandText field.
+        command.CommandText = SQLText
 
         ' SqlClient allows one open reader per connection, so release the reader before running
         ' another command.
