@@ -6,7 +6,7 @@ Imports System.Data.SqlClient
 ''' Wraps one connection and one reused command. The name "datareader", in any case, selects the
 ''' forward-only reader; any other name selects a table in DataSet with its own row cursor.
 ''' </summary>
-public class UDataAccess
+Public Class UDataAccess
     Public DBType As String
     Public ConnectionString As String
     ''' <summary>
@@ -67,7 +67,7 @@ public class UDataAccess
         ' This one command is bound to the connection and reused by every later call, which only
         ' replaces its text.
         If DBType = "SQL" Then
-            Dim SQLComm As SQLClient.SqlCommand
+            Dim SQLComm As SqlClient.SqlCommand
             SQLComm = New SqlClient.SqlCommand("", DBConnection)
             Command = SQLComm
         Else
@@ -311,7 +311,7 @@ public class UDataAccess
         Dim SQLds As DataSet
 
         ' Uses SQLText, not the CommandText field.
-        command.CommandText = SQLText
+        Command.CommandText = SQLText
 
         ' SqlClient allows one open reader per connection, so release the reader before running
         ' another command.
